@@ -101,7 +101,11 @@ Module RS232C
         Do While Rcv.Count < N
             If RS_Stop Then Return True
             Application.DoEvents()
-            If P.BytesToRead > 0 Then Rcv.Add(P.ReadByte())
+            If P.BytesToRead > 0 Then
+                Dim Buf(Math.Min(P.BytesToRead, N - Rcv.Count) - 1) As Byte
+                ReDim Preserve Buf(P.Read(Buf, 0, Buf.Length) - 1)
+                Rcv.AddRange(Buf)
+            End If
         Loop
         Return False
     End Function
