@@ -106,7 +106,6 @@ Public Class DB
                     (Sp, Bp, IO.Ports.Parity.None, 8, IO.Ports.StopBits.Two)
                 ByC = 0
                 With P
-                    .DiscardNull = False
                     .DiscardInBuffer()
                     .DiscardOutBuffer()
                     .DtrEnable = True
@@ -351,10 +350,12 @@ Public Class DB
         If Microsoft.VisualBasic.Left(INMD, 5) <> "USD15" Then
             Str2 = RsOut11("s# 0xC")
             If Str2 = "" Then
+                ButtonDisp(1)
                 Exit Sub
             End If
             Krt = Val(Str2)
             If Krt = 0 Then
+                ButtonDisp(1)
                 Exit Sub
             End If
         Else

@@ -63,7 +63,6 @@ Module RS232C
             Using P As IO.Ports.SerialPort = My.Computer.Ports.OpenSerialPort _
                     (Sp, Bp, IO.Ports.Parity.None, 8, IO.Ports.StopBits.Two)
                 With P
-                    .DiscardNull = False
                     .DiscardInBuffer()
                     .DiscardOutBuffer()
                     .DtrEnable = True
@@ -82,7 +81,7 @@ Module RS232C
                     If ReadBytes(P, Rcv, 6) OrElse ReadBytes(P, Rcv, BitConverter.ToInt32(Rcv.ToArray(), 2) + 3) Then Return Nothing
                 Else
                     Do
-                        If ReadBytes(P, Rcv, 1) Then Return Nothing
+                        If ReadBytes(P, Rcv, Rcv.Count + 1) Then Return Nothing
                     Loop Until Rcv.Count >= 3 AndAlso Rcv(Rcv.Count - 3) = 3 AndAlso Rcv(Rcv.Count - 2) = 13 AndAlso Rcv(Rcv.Count - 1) = 10
                 End If
                 Rcv.RemoveRange(Rcv.Count - 3, 3)

@@ -120,7 +120,7 @@ Class Device
         Records = Records & "/rec"
         Directory.CreateDirectory(Records)
         If Answering Then
-            Procs.Add(Process.Start("mono", AppDomain.CurrentDomain.BaseDirectory & "Usm35.exe " & SetPort & "-dev " & Records))
+            Procs.Add(Process.Start("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Usm35.exe") & " " & SetPort & "-dev " & Records))
             Threading.Thread.Sleep(1000)
         End If
     End Sub
