@@ -12,10 +12,10 @@ Public Class InputBx
     Friend WithEvents Button2 As New Button
 
     Public Sub New()
-        Label1.SetBounds(12, 12, 300, 14)
+        Label1.SetBounds(12, 8, 300, 20)
         Label1.Text = "受信するレコード番号 (例: 1,3,5-8)"
         TextBox1.SetBounds(12, 30, 300, 19)
-        Label2.SetBounds(12, 60, 300, 14)
+        Label2.SetBounds(12, 56, 300, 20)
         Label2.Text = "保存先テーブル名"
         TextBox2.SetBounds(12, 78, 300, 19)
         Button1.SetBounds(12, 110, 105, 26)

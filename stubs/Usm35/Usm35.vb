@@ -72,10 +72,10 @@ Module Usm35
         Return N
     End Function
 
-    ' Takes the bytes that follow "UR n" until the line is quiet for half a second, as n.dat.
+    ' Takes the bytes that follow "UR n" until the line is quiet for 0.2 s, as n.dat.
     Private Sub Receive(ByVal P As SerialPort, ByVal N As Integer)
         Dim Dat As New List(Of Byte)
-        P.ReadTimeout = 500
+        P.ReadTimeout = 200
         Try
             Do
                 Dat.Add(P.ReadByte())
