@@ -6,18 +6,13 @@ Namespace Excel
     <Runtime.InteropServices.ProgId("Excel.Application")> _
     Public Class Application
         Public ReadOnly Workbooks As New Workbooks
-        Private Shown As Boolean
 
         Public Function CentimetersToPoints(ByVal Centimeters As Double) As Double
             Return Centimeters * 72 / 2.54
         End Function
 
-        Public Property Visible As Boolean
-            Get
-                Return Shown
-            End Get
+        Public WriteOnly Property Visible As Boolean
             Set(ByVal value As Boolean)
-                Shown = value
                 If value Then
                     For Each Book As Workbook In Workbooks.Books
                         Book.Sheet.Print()

@@ -6,10 +6,7 @@
 Public Class OleDbConnection
     Friend Inner As New SqliteConnection
 
-    Public Property ConnectionString As String
-        Get
-            Return Inner.ConnectionString
-        End Get
+    Public WriteOnly Property ConnectionString As String
         Set(ByVal value As String)
             For Each Part As String In value.Split(";"c)
                 If Part.Trim().StartsWith("Data Source=", StringComparison.OrdinalIgnoreCase) Then
