@@ -85,9 +85,9 @@ Public Class DB
     End Sub
     ''' <summary>
     ''' Sends a record-upload request to the device and then streams DsB to it over the serial port.
-    ''' Returns -1 when the run was not stopped with Button4, and 0 when it was stopped or the
-    ''' device answered with "?" or "ERR". Both the echo wait and the reply wait poll with DoEvents,
-    ''' so the RS_Stop flag set by Button4 is the only way out of them.
+    ''' Returns -1 when the run was not stopped with Button4, and 0 when it was stopped, the port
+    ''' failed or the device answered with "?" or "ERR". Both the echo wait and the reply wait poll
+    ''' with DoEvents, so the RS_Stop flag set by Button4 is the only way out of them.
     ''' </summary>
     Public Function WriteDataset(ByVal DsNo As Short, ByVal DsB() As Byte, ByVal Sp As String, ByVal Bp As Integer) As Short
         Dim DT As Boolean = True
@@ -159,10 +159,12 @@ Public Class DB
                 ElseIf InStr(1, Rcv, "ERR") <> 0 Then
                     WriteDataset = 0
                     Exit Function
+                ElseIf RS_Stop = True Then
+                    Exit Function
                 End If
 
                 ' Only sent after the device accepted the command; any "?" or "ERR" in the
-                ' collected reply returns 0 before any data byte goes out.
+                ' collected reply, or an abort, returns 0 before any data byte goes out.
                 For jh = 0 To DsB.Length - 1
                     P.Write(DsB, jh, 1)
                 Next
@@ -174,6 +176,8 @@ Public Class DB
             Er = ex.Message & Chr(13)
             Er = Er & "機器とのRS232C通信が不能です。設定を確認して下さい！"
             MsgBox(Er)
+            WriteDataset = 0
+            Exit Function
         End Try
         ' DT is always True, so this is a plain True/False test of RS_Stop.
         Select Case RS_Stop
@@ -388,6 +392,11 @@ Public Class DB
 
             Case Else
                 Call NewTableCheck(InputBXTblN)
+                ' MyTBL keeps its old name when the table already exists or cannot be checked.
+                If MyTBL <> Trim(InputBXTblN) Then
+                    ButtonDisp(1)
+                    Exit Sub
+                End If
         End Select
         Button10.Enabled = False
         ProgressBar1.Maximum = 100
@@ -523,9 +532,9 @@ DAT4Loop:
 
     End Sub
     ''' <summary>
-    ''' Turns a list like "1,3,5-8" into RCV = {1,3,5,6,7,8} and returns the count in GetNo. Single
-    ''' numbers outside 1..MaxD are dropped. A range whose end is below its start is dropped. A
-    ''' range stops after the first value at or above MaxD, so "280-290" with MaxD 283 gives
+    ''' Turns a list like "1,3,5-8" into RCV = {1,3,5,6,7,8} and returns the count in GetNo. Numbers
+    ''' outside 1..MaxD are dropped, in ranges too. A range whose end is below its start is dropped.
+    ''' A range stops after the first value at or above MaxD, so "280-290" with MaxD 283 gives
     ''' 280..283. When nothing is accepted, RCV keeps the caller's array and GetNo is 0.
     ''' </summary>
     Public Sub RcvCheck(ByVal AA As String, ByRef GetNo As Integer, ByRef RCV() As Integer, ByVal MaxD As Integer)
@@ -563,7 +572,7 @@ DAT4Loop:
                         RB = Mid(OS, 1, bd - 1)
                         SB = Mid(OS, bd + 1, Len(OS) - bd)
                         If Val(SB) >= Val(RB) Then
-                            For xb As Integer = Val(RB) To Val(SB)
+                            For xb As Integer = Math.Max(Val(RB), 1) To Math.Min(Val(SB), MaxD)
                                 ReDim Preserve RCV(RC)
                                 RCV(RC) = xb
                                 RC = RC + 1
@@ -602,7 +611,7 @@ DAT4Loop:
                     MyDate = bda & "-" & bbm & "-" & byr
                 End If
                 Ret = RsOut11("TI")
-                MyTime = Format(Ret, "HH:mm:ss")
+                If IsDate(Ret) Then MyTime = Format(CDate(Ret), "HH:mm:ss")
             Case "USM25 S", "USM35X DAC", "USM35 S", "USM35X Rebar"
                 Ret = RsOut11("DE")
                 MyDate = Ret
@@ -898,18 +907,21 @@ DAT4Loop:
             End Select
             wsh.Cells(Trim(Str(Val(row) - 1)), col).Value = "#" & NenS
 
-            Clipboard.SetDataObject(bmp)
-            If Clipboard.GetDataObject().GetDataPresent(DataFormats.Bitmap) Then
-                wsh.Range(col & row).Select()
-                wsh.PasteSpecial(Format:="ビットマップ", Link:=False, DisplayAsIcon:=False)
-            End If
-            Il = Il + 1
+            ' A record with no stored image leaves its place empty.
+            If Lcd Then
+                Clipboard.SetDataObject(bmp)
+                If Clipboard.GetDataObject().GetDataPresent(DataFormats.Bitmap) Then
+                    wsh.Range(col & row).Select()
+                    wsh.PasteSpecial(Format:="ビットマップ", Link:=False, DisplayAsIcon:=False)
+                End If
+                Il = Il + 1
 
-            ' Each paste adds one shape, so the Il-th shape is the one just pasted. The -1 makes
-            ' the 0.5 scale relative to the original size, and 0 keeps the top-left corner fixed.
-            brk = shps.Item(Il)
-            brk.ScaleWidth(0.5, -1, 0)
-            brk.ScaleHeight(0.5, -1, 0)
+                ' Each paste adds one shape, so the Il-th shape is the one just pasted. The -1 makes
+                ' the 0.5 scale relative to the original size, and 0 keeps the top-left corner fixed.
+                brk = shps.Item(Il)
+                brk.ScaleWidth(0.5, -1, 0)
+                brk.ScaleHeight(0.5, -1, 0)
+            End If
 
             If i Mod 20 = 19 Then
                 ' Breaks before row 1 + 58*P, which is the header row of the next page.
@@ -1216,6 +1228,8 @@ DAT4Loop:
             Dim img As System.Drawing.Image = System.Drawing.Bitmap.FromStream(ms)
             g.DrawImage(img, New Rectangle(0, 0, 320, 240), New Rectangle(0, 0, 320, 240), GraphicsUnit.Pixel)
             PictureBox1.Image = bmp
+        Else
+            PictureBox1.Image = Nothing
         End If
         Cursor.Current = Cursors.Default
     End Sub
@@ -1284,6 +1298,8 @@ DAT4Loop:
             Sz0 = g.MeasureString(sw, f)
             g.DrawString(sw, f, SlB, 230 - Sz0.Width, 220)
             PictureBox1.Image = bmp
+        Else
+            PictureBox1.Image = Nothing
         End If
         Cursor.Current = Cursors.Default
     End Sub
@@ -1373,5 +1389,6 @@ DAT4Loop:
         g.DrawLine(Pens.Blue, 0, 0, 220, 240)
 
         PictureBox1.Image = bmp
+        PG.Dispose()
     End Sub
 End Class

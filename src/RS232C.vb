@@ -32,20 +32,20 @@ Module RS232C
     End Function
 
     ''' <summary>
-    ''' "BM" で機器の画面 (Windows BMP) を受け LcdBmp に入れる。できたとき -1、できなかったとき 0。
+    ''' "BM" で機器の画面 (Windows BMP) を受け LcdBmp に入れる。できたとき -1、できなかったとき 0 (LcdBmp は Nothing)。
     ''' </summary>
     Public Function GetBitMap(ByVal Sp As String, ByVal Bp As Integer) As Integer
-        Dim Rcv() As Byte = Talk("BM", Sp, Bp, True)
-        If Rcv Is Nothing Then Return 0
-        LcdBmp = Rcv
+        LcdBmp = Talk("BM", Sp, Bp, True)
+        If LcdBmp Is Nothing Then Return 0
         Return -1
     End Function
 
     ''' <summary>
-    ''' "PA" で選択中レコードの設定値 (20 文字と CR の行) を SetSt に入れる。できたとき -1、できなかったとき 0。
+    ''' "PA" で選択中レコードの設定値 (20 文字と CR の行) を SetSt に入れる。できたとき -1、できなかったとき 0 (SetSt は "")。
     ''' </summary>
     Public Function GetParameter2(ByRef SetSt As String) As Integer
         Dim Ans As String = RsOut11("PA")
+        SetSt = ""
         If Ans = "" Or Ans = "?" Or Ans = "ERR" Then Return 0
         SetSt = Ans
         Return -1

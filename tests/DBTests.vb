@@ -135,7 +135,7 @@ Public Class DBTests
     <Fact>
     Sub ShowsTheStoredScreenAndThePartialWaveformCell()
         NewDatabase()
-        AddRecords("BoltTBL", 3)
+        AddRecords("BoltTBL", 3, NoScreen:=2)
         Dim F As DB = OpenDB()
         F.Button1.PerformClick()
         Dim B As Bitmap = F.PictureBox1.Image
@@ -145,6 +145,12 @@ Public Class DBTests
         B = F.PictureBox1.Image
         Assert.Equal(New Size(230, 240), B.Size)
         Assert.Equal(3, B.GetPixel(5, 20).R)
+        F.DataGridView1.CurrentCell = F.DataGridView1(0, 1)
+        F.Button1.PerformClick()
+        Assert.Null(F.PictureBox1.Image)
+        F.PictureBox1.Image = B
+        F.Button13.PerformClick()
+        Assert.Null(F.PictureBox1.Image)
         F.Close()
     End Sub
 

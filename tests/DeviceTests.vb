@@ -55,6 +55,13 @@ Public Class DeviceTests
             Assert.Contains("Site3", F.Text)
             Assert.Contains("MyTBL=Site3", File.ReadAllText(DataFolder() & "Condition.txt"))
             Assert.Equal({"003", "004"}, Enumerable.Range(0, F.DataGridView1.RowCount).Select(Function(r) F.DataGridView1("FileNo", r).Value))
+            Dim Seen As New List(Of String)
+            AnswerInput("3", "BoltTBL")
+            AnswerMessage(DialogResult.OK, Seen)
+            F.Button10.PerformClick()
+            Assert.Equal({"テーブル名チェック結果"}, Seen)
+            Assert.Equal(2, F.DataGridView1.RowCount)
+            Assert.True(F.Button10.Enabled)
             F.Close()
         End Using
     End Sub
@@ -99,6 +106,14 @@ Public Class DeviceTests
             Assert.True(RS_Stop)
             Assert.True(F.Button10.Enabled)
             Assert.False(F.Button4.Enabled)
+            Using Dev As New IO.Ports.SerialPort(SetPort & "-dev")
+                Dev.Open()
+                Dev.DiscardInBuffer()
+                WhenShown("DB", Sub(G) RS_Stop = True)
+                Assert.Equal(0, F.WriteDataset(7, {1, 2, 3}, SetPort, Bps))
+                Threading.Thread.Sleep(300)
+                Assert.Equal(1, Dev.BytesToRead)
+            End Using
             F.Close()
         End Using
     End Sub
@@ -136,6 +151,8 @@ Public Class DeviceTests
             Dim MyTime As String = ""
             F.GetDateTime("USM35X DAC", "V 03.04.01", MyDate, MyTime)
             Assert.Equal(Now.Year, Date.ParseExact(MyDate, "dd.MM.yyyy", Nothing).Year)
+            Assert.Matches("^\d\d:\d\d:\d\d$", MyTime)
+            F.GetDateTime("USM25 J", "V 03.04.01", MyDate, MyTime)
             Assert.Matches("^\d\d:\d\d:\d\d$", MyTime)
         End Using
     End Sub

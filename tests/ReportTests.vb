@@ -3,11 +3,11 @@
 ''' </summary>
 Public Class ReportTests
     ''' <summary>
-    ''' Clicks B on a screen over N records and returns the printed sheet, a line a cell, picture or break.
+    ''' Clicks B on a screen over N records, of which record NoScreen has no screen image, and returns the printed sheet, a line a cell, picture or break.
     ''' </summary>
-    Private Function Report(ByVal N As Integer, ByVal B As Func(Of DB, Button)) As List(Of String)
+    Private Function Report(ByVal N As Integer, ByVal B As Func(Of DB, Button), Optional ByVal NoScreen As Integer = 0) As List(Of String)
         NewDatabase()
-        AddRecords("BoltTBL", N)
+        AddRecords("BoltTBL", N, NoScreen)
         Dim F As DB = OpenDB()
         Dim Out As New StringWriter
         Dim Std As TextWriter = Console.Out
@@ -35,6 +35,13 @@ Public Class ReportTests
         Assert.Equal("picture" & vbTab & "D50", Pics(19).Substring(0, 11))
         Assert.Equal("picture" & vbTab & "A64", Pics(20).Substring(0, 11))
         Assert.Equal({"break" & vbTab & "59:59"}, Sheet.FindAll(Function(L) L.StartsWith("break")))
+    End Sub
+
+    <Fact>
+    Sub Report4x5LeavesThePlaceOfARecordWithNoScreenEmpty()
+        Dim Sheet As List(Of String) = Report(3, Function(F) F.Button11, 2)
+        Assert.Contains("cell" & vbTab & "B5" & vbTab & "#002", Sheet)
+        Assert.Equal({"A6", "C6"}, Sheet.FindAll(Function(L) L.StartsWith("picture")).Select(Function(L) L.Split(vbTab)(1)))
     End Sub
 
     <Fact>

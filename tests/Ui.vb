@@ -21,9 +21,9 @@ Module Ui
 
     ''' <summary>
     ''' Adds records 1..N to table Tn through the data adapter, as AddRecord does: FileNo "001"...,
-    ''' settings with D-DELAY n and RANGE 100, and a 320 x 240 screen image.
+    ''' settings with D-DELAY n and RANGE 100, and a 320 x 240 screen image, which record NoScreen lacks.
     ''' </summary>
-    Sub AddRecords(ByVal Tn As String, ByVal N As Integer)
+    Sub AddRecords(ByVal Tn As String, ByVal N As Integer, Optional ByVal NoScreen As Integer = 0)
         Dim Cn As New OleDbConnection
         Cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & DataFolder() & "BoltDOC35.mdb"
         Dim Da As New OleDbDataAdapter("SELECT * FROM [" & Tn & "]", Cn)
@@ -36,7 +36,7 @@ Module Ui
             Dr("DatNo") = Tb.Rows.Count + 1
             Dr("FileNo") = Format(i, "000")
             Dr("Settings") = Settings(i, 100)
-            Dr("EL") = Screen(i)
+            If i <> NoScreen Then Dr("EL") = Screen(i)
             Tb.Rows.Add(Dr)
         Next
         Cb.DataAdapter = Da
