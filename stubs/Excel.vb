@@ -89,10 +89,7 @@ Namespace Excel
             Me.Address = Address
         End Sub
 
-        Public Property Value As Object
-            Get
-                Return If(Sheet.Values.ContainsKey(Address), Sheet.Values(Address), Nothing)
-            End Get
+        Public WriteOnly Property Value As Object
             Set(ByVal value As Object)
                 Sheet.Values(Address) = value
             End Set
