@@ -90,14 +90,9 @@ Public Class DB
     ''' with DoEvents, so the RS_Stop flag set by Button4 is the only way out of them.
     ''' </summary>
     Public Function WriteDataset(ByVal DsNo As Short, ByVal DsB() As Byte, ByVal Sp As String, ByVal Bp As Integer) As Short
-        Dim DT As Boolean = True
         Dim Rcv As String = ""
-        Dim RcvL As String = ""
         Dim CmdL As String = ""
-        Dim TmpL As String = ""
         Dim Rcvd As String
-        Dim OcL As Integer = 1
-        Dim Mst As Integer = 0
         Dim Er As String = ""
         Dim ByC As Integer
         RS_Stop = False
@@ -179,11 +174,10 @@ Public Class DB
             WriteDataset = 0
             Exit Function
         End Try
-        ' DT is always True, so this is a plain True/False test of RS_Stop.
         Select Case RS_Stop
             Case False
                 WriteDataset = -1
-            Case DT
+            Case True
                 WriteDataset = 0
         End Select
     End Function
