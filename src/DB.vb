@@ -12,7 +12,6 @@ Public Class DB
     Dim cn As New OleDbConnection
     Dim ds As New DataSet("ds_USM")
     Dim da As New OleDbDataAdapter
-    Dim tb As DataTable
     Dim mySQL As String
     Dim DbName As String
 
@@ -486,7 +485,6 @@ DAT4Loop:
         Dim odr As DataRow
         Dim tbl As DataTable
         Dim Tn As Short = 0
-        Dim Ckt As Integer = 0
         Try
             Dim DatName As String = GetFolderPath(SpecialFolder.MyDocuments) & "\Gallazo\USM35\" & "BoltDOC35.mdb"
 
@@ -514,7 +512,7 @@ DAT4Loop:
             Next
             ' MyTBL is set before the table is made, and WriteCondition saves the new name.
             MyTBL = Trim(AA)
-            Ckt = TableList.MakeNewTBL(Trim(AA))
+            Call TableList.MakeNewTBL(Trim(AA))
             FDMain.WriteCondition()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
@@ -535,7 +533,6 @@ DAT4Loop:
         Dim OS As String
         Dim RB As String
         Dim SB As String
-        Dim XS As String = AA
         Dim CM As Integer
         Dim bd As Integer
         Dim RC As Integer = 0
@@ -579,7 +576,6 @@ DAT4Loop:
                 End Select
             End If
         Loop
-        AA = XS
         GetNo = RC
     End Sub
     ''' <summary>
@@ -1002,13 +998,10 @@ DAT4Loop:
             wsh.Range(CellS).Font.Bold = True
             bmp = New Bitmap(230, 240)
             g = Graphics.FromImage(bmp)
-            Dim TB1 As Integer = 1
-            Dim TB2 As Integer = 1
             Dim Nnc As String = ""
             Dim TimC As String = ""
             Dim TimN As String = ""
 
-            Dim DferrM As System.Drawing.Pen = New System.Drawing.Pen(System.Drawing.Color.Black, 1)
             Dim DfSlB As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
             Dim f As Font = New Font("Times New Roman", 14, FontStyle.Regular)
             Dim b As SolidBrush = New SolidBrush(Color.Black)
@@ -1169,8 +1162,6 @@ DAT4Loop:
     ''' Shows the stored 320 x 240 image of the current record unchanged.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        Dim VrNumr As Integer = 1
-        Dim CL As Integer = 1
         Dim No As String = ""
         Dim Tl As String = ""
         Dim sw As String = ""
@@ -1178,11 +1169,6 @@ DAT4Loop:
         Dim CMT As Object
         Dim rc As Integer
         Dim bf As Integer
-        Dim errM As System.Drawing.Pen = New System.Drawing.Pen(System.Drawing.Color.Black, 1)
-        Dim SlB As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
-        Dim f As Font = New Font("Times New Roman", 12, FontStyle.Regular)
-        Dim b As SolidBrush = New SolidBrush(Color.Black)
-        Dim Sz0 As SizeF = New SizeF()
         rc = ds.Tables("ds_USM").Rows.Count
         If rc <= 0 Then Exit Sub
         Cursor.Current = Cursors.WaitCursor
@@ -1233,8 +1219,6 @@ DAT4Loop:
     ''' as Send_AScan35.
     ''' </summary>
     Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
-        Dim VrNumr As Integer = 1
-        Dim CL As Integer = 1
         Dim No As String = ""
         Dim Tl As String = ""
         Dim sw As String = ""
@@ -1242,7 +1226,6 @@ DAT4Loop:
         Dim CMT As Object
         Dim rc As Integer
         Dim bf As Integer
-        Dim errM As System.Drawing.Pen = New System.Drawing.Pen(System.Drawing.Color.Black, 1)
         Dim SlB As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
         Dim f As Font = New Font("Times New Roman", 12, FontStyle.Regular)
         Dim b As SolidBrush = New SolidBrush(Color.Black)
@@ -1305,7 +1288,6 @@ DAT4Loop:
     ''' </summary>
     Public Sub GetRstRend(ByVal SetSt As String, ByRef Rstart As String, ByRef Rend As String)
         Dim PT As Integer = 0
-        Dim SR As Integer = 0
         Dim AS1 As String = ""
         Dim AS2 As String = ""
         Rstart = ""
@@ -1348,14 +1330,8 @@ DAT4Loop:
     Public Sub WaveDisp35(ByVal EH() As Integer)
         Dim bmp As Object = New Bitmap(320, 240)
         Dim g As System.Drawing.Graphics = Graphics.FromImage(bmp)
-        Dim BB As System.Drawing.SolidBrush
         Dim ER As System.Drawing.Pen
-        Dim PG As System.Drawing.Graphics = PictureBox1.CreateGraphics()
         ER = New System.Drawing.Pen(System.Drawing.Color.Black, 1)
-        BB = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
-        Dim f As Font = New Font("Times New Roman", 9, FontStyle.Regular)
-        Dim b As SolidBrush = New SolidBrush(Color.Black)
-        Dim Sz0 As SizeF = New SizeF()
 
         Dim EHB As Integer = UBound(EH)
         Dim GLFT As Integer = 10
@@ -1366,7 +1342,6 @@ DAT4Loop:
         Dim EHR As Integer = 0
         Dim EHt As Integer = 0
         Dim EHbt As Integer = 0
-        Dim VL As Integer = 0
         g.Clear(Color.White)
         g.SetClip(New Rectangle(GLFT, GTOP, GRIT, GBOT))
         ER.DashStyle = Drawing2D.DashStyle.Solid
@@ -1383,6 +1358,5 @@ DAT4Loop:
         g.DrawLine(Pens.Blue, 0, 0, 220, 240)
 
         PictureBox1.Image = bmp
-        PG.Dispose()
     End Sub
 End Class
