@@ -15,7 +15,7 @@ Public Class DB
     Dim mySQL As String
     Dim DbName As String
 
-    Private Sub DB1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub DB_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim ps As DataColumn()
         MyTBL = Trim(MyTBL)
         If MyTBL = "" Then MyTBL = "BoltTBL"
@@ -321,7 +321,7 @@ Public Class DB
         Dim Str3 As String = ""
         Dim rgNo(0) As Integer
         Dim Inbx As InputBx
-        Dim Krt As Integer
+        Dim MaxD As Integer
         ButtonDisp(0)
         EHr = RS232C.GetID(ID, SetPort, Bps)
         If EHr <> -1 Then
@@ -350,16 +350,16 @@ Public Class DB
                 ButtonDisp(1)
                 Exit Sub
             End If
-            Krt = Val(Str2)
-            If Krt = 0 Then
+            MaxD = Val(Str2)
+            If MaxD = 0 Then
                 ButtonDisp(1)
                 Exit Sub
             End If
         Else
-            Krt = 283
+            MaxD = 283
         End If
 
-        Call RcvCheck(Str1, EHr, rgNo, Krt)
+        Call RcvCheck(Str1, EHr, rgNo, MaxD)
         If EHr = 0 Then
             ButtonDisp(1)
             ProgressBar1.Visible = False
@@ -410,7 +410,7 @@ Public Class DB
             End If
             TextBox1.Visible = True
             Application.DoEvents()
-            Dim e45Tr As Boolean = False
+            Dim SkipRec As Boolean = False
             TextBox1.Text = "   #" & Trim(Str(rgNo(Ua))) & " を受信処理中です"
             ' Selects record n on the device. Only type 1 is received; type 0 and any other value
             ' fall through to the next record.
@@ -428,7 +428,7 @@ Public Class DB
                     Str2 = RsOut11("RD 1")
                     ' A "?" in the reply skips the record, still after the wait below.
                     If InStr(1, Str2, "?") > 0 Then
-                        e45Tr = True
+                        SkipRec = True
                     End If
                     Select Case Microsoft.VisualBasic.Left(INMD, 5)
                         Case Is = "USM35"
@@ -436,7 +436,7 @@ Public Class DB
                         Case Else
                             System.Threading.Thread.Sleep(400)
                     End Select
-                    If e45Tr Then GoTo DAT4Loop
+                    If SkipRec Then GoTo NextRec
                     Str1 = RsOut11("SL")
                     System.Threading.Thread.Sleep(300)
                     ProgressBar1.Value = 5
@@ -462,7 +462,7 @@ Public Class DB
                     Application.DoEvents()
                     DataGridView1.Visible = True
             End Select
-DAT4Loop:
+NextRec:
             If rgNo.Length > 0 Then
                 ProgressBar2.Value = ((Ua + 1) * 100) / (rgNo.Length)
             End If
@@ -476,11 +476,11 @@ DAT4Loop:
         Cursor.Current = Cursors.Default
     End Sub
     ''' <summary>
-    ''' Creates table AA and makes it the work table, unless a user table of that name already
+    ''' Creates table NewTbl and makes it the work table, unless a user table of that name already
     ''' exists. The schema query with "TABLE" lists user tables only, and column 2 of each schema
     ''' row is the table name. The comparison is case-sensitive under Option Compare Binary.
     ''' </summary>
-    Private Sub NewTableCheck(ByVal AA As String)
+    Private Sub NewTableCheck(ByVal NewTbl As String)
         Dim OleDbConnection1 As New OleDbConnection
         Dim odr As DataRow
         Dim tbl As DataTable
@@ -505,14 +505,14 @@ DAT4Loop:
             Next
 
             For Each TbName As String In TbNList
-                If AA = TbName Then
+                If NewTbl = TbName Then
                     MsgBox("同一名のテーブルが存在するため作業を中止します", vbCritical, "テーブル名チェック結果")
                     Exit Sub
                 End If
             Next
             ' MyTBL is set before the table is made, and WriteCondition saves the new name.
-            MyTBL = Trim(AA)
-            Call TableList.MakeNewTBL(Trim(AA))
+            MyTBL = Trim(NewTbl)
+            Call TableList.MakeNewTBL(Trim(NewTbl))
             FDMain.WriteCondition()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
@@ -529,7 +529,7 @@ DAT4Loop:
     ''' A range stops after the first value at or above MaxD, so "280-290" with MaxD 283 gives
     ''' 280..283. When nothing is accepted, RCV keeps the caller's array and GetNo is 0.
     ''' </summary>
-    Public Sub RcvCheck(ByVal AA As String, ByRef GetNo As Integer, ByRef RCV() As Integer, ByVal MaxD As Integer)
+    Public Sub RcvCheck(ByVal RecList As String, ByRef GetNo As Integer, ByRef RCV() As Integer, ByVal MaxD As Integer)
         Dim OS As String
         Dim RB As String
         Dim SB As String
@@ -537,18 +537,18 @@ DAT4Loop:
         Dim bd As Integer
         Dim RC As Integer = 0
         Do
-            If Len(AA) < 1 Then
+            If Len(RecList) < 1 Then
                 Exit Do
             End If
-            CM = InStr(1, AA, ",")
+            CM = InStr(1, RecList, ",")
             ' CM = 1 (leading comma) is not split, so the whole rest of the string becomes one
             ' token.
             If CM > 1 Then
-                OS = Mid(AA, 1, CM - 1)
-                AA = Mid(AA, CM + 1, Len(AA) - CM)
+                OS = Mid(RecList, 1, CM - 1)
+                RecList = Mid(RecList, CM + 1, Len(RecList) - CM)
             Else
-                OS = Mid(AA, 1, Len(AA))
-                AA = ""
+                OS = Mid(RecList, 1, Len(RecList))
+                RecList = ""
             End If
             If Len(OS) > 0 Then
                 bd = InStr(1, OS, "-")
@@ -747,13 +747,13 @@ DAT4Loop:
     ''' Excel window. The clipboard is used for each image, which replaces its previous content.
     ''' </summary>
     Public Sub Send_AScan45()
-        Dim NenS As String = ""
+        Dim No As String = ""
         Dim rs As Integer
         Dim i As Integer
         Dim CellS As String
         Dim CMT As Object
         rs = 0
-        NenS = ""
+        No = ""
         rs = DataGridView1.RowCount
         If rs <= 0 Then Exit Sub
 
@@ -762,7 +762,7 @@ DAT4Loop:
         Dim exObj As Object
         exObj = CreateObject("Excel.Application")
 
-        Dim brk As Object
+        Dim shp As Object
         Dim wbk As Object = exObj.Workbooks.Add()
         Dim wsh As Object = wbk.Worksheets(1)
         Dim shps As Object = wsh.Shapes
@@ -813,9 +813,9 @@ DAT4Loop:
             CMT = DataGridView1.Item(1, i).Value
             Select Case Type.GetTypeCode(CMT.GetType)
                 Case TypeCode.String
-                    NenS = CMT
+                    No = CMT
                 Case TypeCode.DBNull
-                    NenS = ""
+                    No = ""
             End Select
             CMT = DataGridView1.Item(3, i).Value
             Select Case Type.GetTypeCode(CMT.GetType)
@@ -895,7 +895,7 @@ DAT4Loop:
                     col = "D"
                     row = Trim(Str(50 + (P - 1) * 58))
             End Select
-            wsh.Cells(Trim(Str(Val(row) - 1)), col).Value = "#" & NenS
+            wsh.Cells(Trim(Str(Val(row) - 1)), col).Value = "#" & No
 
             ' A record with no stored image leaves its place empty.
             If Lcd Then
@@ -908,9 +908,9 @@ DAT4Loop:
 
                 ' Each paste adds one shape, so the Il-th shape is the one just pasted. The -1 makes
                 ' the 0.5 scale relative to the original size, and 0 keeps the top-left corner fixed.
-                brk = shps.Item(Il)
-                brk.ScaleWidth(0.5, -1, 0)
-                brk.ScaleHeight(0.5, -1, 0)
+                shp = shps.Item(Il)
+                shp.ScaleWidth(0.5, -1, 0)
+                shp.ScaleHeight(0.5, -1, 0)
             End If
 
             If i Mod 20 = 19 Then
@@ -926,7 +926,7 @@ DAT4Loop:
 
         wsh.Range("A1").Select()
         exObj.Visible = True
-        brk = Nothing
+        shp = Nothing
         shps = Nothing
         wsh = Nothing
         wbk = Nothing
@@ -956,7 +956,7 @@ DAT4Loop:
         Dim exObj As Object
         exObj = CreateObject("Excel.Application")
 
-        Dim brk As Object
+        Dim shp As Object
         Dim wbk As Object = exObj.Workbooks.Add()
         Dim wsh As Object = wbk.Worksheets(1)
         Dim shps As Object = wsh.Shapes
@@ -998,7 +998,7 @@ DAT4Loop:
             wsh.Range(CellS).Font.Bold = True
             bmp = New Bitmap(230, 240)
             g = Graphics.FromImage(bmp)
-            Dim Nnc As String = ""
+            Dim No As String = ""
             Dim TimC As String = ""
             Dim TimN As String = ""
 
@@ -1019,9 +1019,9 @@ DAT4Loop:
             CMT = dr("FileNo")
             Select Case Type.GetTypeCode(CMT.GetType)
                 Case TypeCode.String
-                    Nnc = CMT
+                    No = CMT
                 Case TypeCode.DBNull
-                    Nnc = ""
+                    No = ""
             End Select
             CMT = dr("EL")
             Select Case Type.GetTypeCode(CMT.GetType)
@@ -1042,7 +1042,7 @@ DAT4Loop:
                 ' it, the delay at the bottom left, and the range end right-aligned at the bottom.
                 g.DrawImage(img, New Rectangle(5, 20, 220, 201), New Rectangle(0, 0, 220, 201), GraphicsUnit.Pixel)
 
-                g.DrawString("# " & Trim(Nnc), f, b, 5, 0)
+                g.DrawString("# " & Trim(No), f, b, 5, 0)
                 g.DrawString(TimC, f, b, 2, 220)
                 Sz0 = g.MeasureString(TimN, f)
                 ' The right edge at x = 230 is the bitmap width, so the text ends flush with it.
@@ -1104,10 +1104,10 @@ DAT4Loop:
             End If
             Il = Il + 1
 
-            brk = shps.Item(Il)
+            shp = shps.Item(Il)
             ' Relative to the original size: 85 % width and 75 % height.
-            brk.ScaleWidth(0.85, -1, 0)
-            brk.ScaleHeight(0.75, -1, 0)
+            shp.ScaleWidth(0.85, -1, 0)
+            shp.ScaleHeight(0.75, -1, 0)
             If i Mod 15 = 14 Then
                 ' For p = 1 the break is before row 60, and the next header row is 61.
                 WA = Trim(Str(60 * p)) & ":" & Trim(Str(60 * p))
@@ -1122,7 +1122,7 @@ DAT4Loop:
         wsh.Range("B3").Select()
         exObj.Visible = True
 
-        brk = Nothing
+        shp = Nothing
         shps = Nothing
         wsh = Nothing
         wbk = Nothing
