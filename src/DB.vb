@@ -91,7 +91,6 @@ Public Class DB
     Public Function WriteDataset(ByVal DsNo As Short, ByVal DsB() As Byte, ByVal Sp As String, ByVal Bp As Integer) As Short
         Dim Rcv As String = ""
         Dim CmdL As String = ""
-        Dim Rcvd As String
         Dim Er As String = ""
         Dim ByC As Integer
         RS_Stop = False
@@ -125,8 +124,7 @@ Public Class DB
                         Application.DoEvents()
                         ByC = P.BytesToRead
                         If ByC > 0 Then
-                            Rcvd = Chr(P.ReadChar())
-                            Rcv = Rcv & Rcvd
+                            Rcv = Rcv & Chr(P.ReadChar())
                             Exit Do
                         End If
                     Loop
@@ -142,8 +140,7 @@ Public Class DB
                     ' read, so nothing after the terminator is taken from the port.
                     If InStr(1, Rcv, Chr(3) & vbCr & vbLf) <> 0 Then Exit Do
                     If ByC > 0 Then
-                        Rcvd = Chr(P.ReadChar())
-                        Rcv = Rcv & Rcvd
+                        Rcv = Rcv & Chr(P.ReadChar())
                     End If
                 Loop
 
