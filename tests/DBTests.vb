@@ -1,5 +1,5 @@
 ''' <summary>
-''' The start and the database screen's jobs that need no device: opening, records, tables,
+''' The start and what the database screen does without a device: opening, records, tables,
 ''' the stored screen, the partial-waveform cell, the waveform drawing and help.
 ''' </summary>
 Public Class DBTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs that talk to the flaw detector, against the device stand-in on a pty pair.
+''' What talks to the flaw detector, against the device stand-in on a pty pair.
 ''' </summary>
 Public Class DeviceTests
     ''' <summary>
